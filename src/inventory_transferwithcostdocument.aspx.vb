@@ -7,7 +7,7 @@ Imports POSMySQL.POSControl
 Imports pRoMiSeLanguage.pRoMiSeLanguage
 Imports POSInventoryPOROModule
 
-Partial Class Inventory_TransferWithCostDocument
+Partial Public Class Inventory_TransferWithCostDocument
     Inherits System.Web.UI.Page
 
 #Region "Declare Variable"
