@@ -383,7 +383,7 @@ Partial Class Inventory_TransferWithCostDocument
             msgApprove = ListLangData(1).Lang  'อนุมัติการทำงานเรียบร้อยแล้ว
             msgCancel = ListLangData(2).Lang  'ยกเลิกการทำงานเรียบร้อยแล้ว
             msgDelete = ListLangData(3).Lang  'ลบสินค้าออกจากเอกสารเรียบร้อยแล้ว
-            msgCheckMaterial = ListLangData(5).Lang  'กรุณาตรวจสอบรายการสินค้าก่อนนำเข้าสต๊อก
+            msgCheckMaterial = ListLangData(4).Lang  'กรุณาตรวจสอบรายการสินค้าก่อนนำเข้าสต๊อก
 
             msgTransferUpToAmount = GetLangText(ListLangData, 5, "ระบบไม่อนุญาตให้โอนสินค้าเกิน") & " " & docTypeProperty.CanReceiveAmountUpToPercent & " " & GetLangText(ListLangData, 6, "% ของจำนวนขอสินค้า") 'ระบบไม่อนุญาตให้ตรวจรับเกิน XX % ของจำนวนขอสินค้า
 

@@ -200,7 +200,10 @@ Partial Class Inventory_TransferWithCostDocument
                             msgResponse.Text = msg
                             CheckForWorkingDocument(staffID, msg)
                         Else
-                            Response.Redirect("TransferWithCostDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
+                            ' The approved document is shown in this response, as a redirect would drop the
+                            ' stock popup script.
+                            DisableButton()
+                            ShowReport(FocusControl.Initail)
                         End If
                     End If
 
