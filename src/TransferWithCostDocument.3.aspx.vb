@@ -39,6 +39,8 @@ Partial Class Inventory_TransferWithCostDocument
         Dim isDiscount As Boolean = False
         Dim MaterialNetPrice As Decimal = 0
         Dim RowCount As Integer = 0
+        ' The discount type posted from the edit row, read before the lines below reset the list.
+        Dim postedPercent As Boolean = (ddlDiscount.SelectedValue = 2)
 
         DisplayDocumentHeaderAndSummary(docTransferData)
         ' The header checkbox uses class chks_11, while the line checkboxes use chks_12.
@@ -98,6 +100,15 @@ Partial Class Inventory_TransferWithCostDocument
                         ddlDiscount.SelectedValue = 2
                     End If
                     MaterialNetPrice = docTransferData.DocDetailList(i).MaterialNetPrice
+                    ' A postback from a field of the edit row keeps what was typed there.
+                    If actionBy <> FocusControl.Initail Then
+                        Amount = CDec(txtAmount.Text)
+                        DiscountValue = CDec(txtDiscount.Text)
+                        ddlDiscount.SelectedValue = If(postedPercent, 2, 1)
+                        MaterialVATType = ddlVAT.SelectedValue
+                        UnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
+                    End If
+                    isDiscount = (ddlDiscount.SelectedValue = 2)
 
                     ' Once the edited line is found, every later line goes to sb_row2. With
                     ' duplicate IDs, each match overwrites the loaded values, and hdfIndexList
@@ -238,9 +249,9 @@ Partial Class Inventory_TransferWithCostDocument
                 ddlVAT.SelectedValue = MaterialVATType
                 Select Case actionBy
                     ' When the postback came from one of these fields, the price is taken from the
-                    ' price box. CDec throws if that text is not numeric. Amount and discount
-                    ' still come from the stored line.
-                    Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
+                    ' price box, as the other values were taken from theirs. CDec throws if that
+                    ' text is not numeric.
+                    Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.isDiscount, FocusControl.VAT
                         UnitPrice = CDec(txtPricePerUnit.Text)
                         MaterialNetPrice = objInv.CalculateMaterialTotalPrice(Amount, UnitPrice, DiscountValue, isDiscount, MaterialVATType)
 

@@ -139,6 +139,13 @@ Partial Class Inventory_TransferWithCostDocument
                     Else
                         decTotalPrice = CDec(docTransferCompareData.MainDocument.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC))
                     End If
+                    ' A postback from a field of the edit row keeps what was typed there.
+                    If actionBy <> FocusControl.Initail Then
+                        decAmount = CDec(txtAmount.Text)
+                        decDisc = CDec(txtDiscount.Text)
+                        iVAT = ddlVAT.SelectedValue
+                        iUnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
+                    End If
                     strUnitName = docTransferCompareData.MainDocument.DocDetailList(i).UnitName
                     intDefaultUnitBal = -1
 
@@ -346,11 +353,11 @@ Partial Class Inventory_TransferWithCostDocument
 
                 txtDiscount.Text = decDisc.ToString(formatObject.CurrencyFormat, InvC)
 
-                ' After a change to Amount, Price, Discount or VAT, the price typed in the box is
+                ' After a change to Amount, Price, Discount, its type or VAT, the price typed in the box is
                 ' kept and the total is recomputed from it. CDec fails if that text is empty or
                 ' not numeric. In every other case the stored line price is loaded into the box.
                 Select Case actionBy
-                    Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
+                    Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.isDiscount, FocusControl.VAT
                         decPricePerUnit = CDec(txtPricePerUnit.Text)
                         ' decDisc comes from the stored line, while bDiscount comes from the
                         ' posted dropdown.

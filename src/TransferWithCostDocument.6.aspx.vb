@@ -127,20 +127,9 @@ Partial Class Inventory_TransferWithCostDocument
                     ' and only reformatted.
                     txtAmount.Text = amount.ToString(formatObject.MaterialQtyFormat, InvC)
                     txtDiscount.Text = discount.ToString(formatObject.CurrencyFormat, InvC)
-                    '----เพื่อแสดงหน่วยเริ่มต้น-----
-                    Dim unitID As Integer = -1
-                    Try
-                        If lMaterial(0).AddUnitLargeID > 0 Then
-                            unitID = lMaterial(0).AddUnitLargeID
-                        Else
-                            unitID = -1
-                        End If
-                    Catch ex As Exception
-
-                    End Try
-                    '--------แก้เพื่อ หาหน่วย ต่ำสุด ในหน่วยของเอกสาร
+                    ' The unit chosen in the list stays selected, with its stock.
                     Call UnitName(focusControls, -1, lMaterial(0).MaterialID, _
-                                    unitID, Request.QueryString("DocumentShopID"))
+                                    RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue), Request.QueryString("DocumentShopID"))
                     If IsNumeric(txtAmount.Text) Then
                         amount = CDec(txtAmount.Text)
                     End If
@@ -150,8 +139,8 @@ Partial Class Inventory_TransferWithCostDocument
                     If IsNumeric(txtDiscount.Text) Then
                         discount = CDec(txtDiscount.Text)
                     End If
-                    ddlVAT.SelectedValue = lMaterial.Item(0).MaterialTaxType
-                    totalPrice = objInv.CalculateMaterialTotalPrice(amount, pricePerUnit, discount, isDiscount, lMaterial.Item(0).MaterialTaxType)
+                    ' The VAT type chosen in the list counts.
+                    totalPrice = objInv.CalculateMaterialTotalPrice(amount, pricePerUnit, discount, isDiscount, CInt(ddlVAT.SelectedValue))
                     lbTotal.Text = totalPrice.ToString(formatObject.CurrencyFormat, InvC)
                 Else
                     btnSaveMaterial.Disabled = True

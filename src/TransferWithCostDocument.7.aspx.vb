@@ -59,6 +59,26 @@ Partial Class Inventory_TransferWithCostDocument
         InitailMaterialInControl(FocusControl.Code)
     End Sub
 
+    Protected Sub txtAmount_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtAmount.TextChanged
+        SetMaterialInControl(FocusControl.Amount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub txtPricePerUnit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtPricePerUnit.TextChanged
+        SetMaterialInControl(FocusControl.Price, txtCode.Text, False)
+    End Sub
+
+    Protected Sub txtDiscount_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDiscount.TextChanged
+        SetMaterialInControl(FocusControl.Discount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub ddlDiscount_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlDiscount.SelectedIndexChanged
+        SetMaterialInControl(FocusControl.isDiscount, txtCode.Text, False)
+    End Sub
+
+    Protected Sub ddlVAT_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlVAT.SelectedIndexChanged
+        SetMaterialInControl(FocusControl.VAT, txtCode.Text, False)
+    End Sub
+
     Protected Sub btnSaveMaterial_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveMaterial.ServerClick
         Dim msg As String = ""
         Dim Amount As Decimal = 0

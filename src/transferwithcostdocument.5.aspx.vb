@@ -721,13 +721,15 @@ Partial Class Inventory_TransferWithCostDocument
                 ddlUnit.Items(0).Value = -1
             End If
 
+            ' A looked-up material shows the selected unit's price; on other actions the price
+            ' box keeps what it holds.
             If sValue <> "" Then
                 ddlUnit.SelectedValue = sValue
-                txtPricePerUnit.Text = ss_Price
+                If actionby = FocusControl.Code Then txtPricePerUnit.Text = ssPriceRight
             End If
 
-            ' Only a change of unit replaces the price box with the selected unit's price, and
-            ' only when that unit has a positive default price.
+            ' A change of unit replaces the price box with the selected unit's price, only when
+            ' that unit has a positive default price.
             Select Case actionby
                 Case FocusControl.Unit
                     If ssPriceRight <> "" Then

@@ -69,6 +69,7 @@ Public Class LifeCycleTests
                 Assert.Contains("window.open('MaterialInSockForTransfer.aspx?Action=1&DocumentID=" & allowed.Value("hdfDocumentID"), allowed.Html)
                 Assert.Equal(2, Steps.DocumentStatus(allowed))
                 Assert.Equal("Approved", allowed.Text("lbDocumentStatus"))
+                allowed.PostBack("btnCancelDocment")
             End Sub)
         Dim refused As PageClient = Nothing
         Db.WithSetting("property", "AllowTranferWhenNoMaterialInStock", 1, Sub() refused = Steps.AddLine(Steps.NewSavedDocument(), "M003", "1000"))

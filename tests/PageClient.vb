@@ -11,6 +11,7 @@ Public Class PageClient
 
     Public Sub New(Optional ByVal signIn As Boolean = True)
         client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()})
+        client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/156.0 Safari/537.36")
         If signIn Then Send(HttpMethod.Post, Site & "/logout.aspx", New Dictionary(Of String, String) From {{"UserName", "somchai"}})
     End Sub
 
@@ -41,6 +42,9 @@ Public Class PageClient
         Return Me
     End Function
 
+    ''' <summary>The rest of a tag, whose quoted values may hold a "&gt;".</summary>
+    Private Const TagRest As String = "(?:""[^""]*""|[^>""])*>"
+
     Private Shared Function Attr(ByVal tag As String, ByVal name As String) As String
         Dim m As Match = Regex.Match(tag, "\s" & name & "=""([^""]*)""", RegexOptions.IgnoreCase)
         Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
@@ -49,7 +53,7 @@ Public Class PageClient
     ''' <summary>What a browser would post: enabled inputs (checked boxes only) and each list's selection.</summary>
     Private Function FormFields() As Dictionary(Of String, String)
         Dim form As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Html, "<input\b[^>]*>")
+        For Each m As Match In Regex.Matches(Html, "<input\b" & TagRest)
             Dim name As String = Attr(m.Value, "name")
             If name Is Nothing OrElse Attr(m.Value, "disabled") IsNot Nothing Then Continue For
             If Attr(m.Value, "type") = "checkbox" AndAlso Attr(m.Value, "checked") Is Nothing Then Continue For
@@ -62,19 +66,19 @@ Public Class PageClient
     End Function
 
     Public Function Value(ByVal name As String) As String
-        Return Attr(Regex.Match(Html, "<input\b[^>]*name=""" & name & """[^>]*>").Value, "value")
+        Return Attr(Regex.Match(Html, "<input\b[^>]*name=""" & name & """" & TagRest).Value, "value")
     End Function
 
     Public Function Options(ByVal name As String) As List(Of String)
         Dim list As String = Regex.Match(Html, "<select\b[^>]*name=""" & name & """.*?</select>", RegexOptions.Singleline).Value
-        Return Regex.Matches(list, "<option\b[^>]*>").Select(Function(o) Attr(o.Value, "value")).ToList()
+        Return Regex.Matches(list, "<option\b" & TagRest).Select(Function(o) Attr(o.Value, "value")).ToList()
     End Function
 
     Public Function Selected(ByVal name As String) As String
         Dim list As String = Regex.Match(Html, "<select\b[^>]*name=""" & name & """.*?</select>", RegexOptions.Singleline).Value
-        Dim chosen As Match = Regex.Match(list, "<option\b[^>]*selected=""selected""[^>]*>")
-        If Not chosen.Success Then chosen = Regex.Match(list, "<option\b[^>]*>")
-        Return If(chosen.Success, Attr(chosen.Value, "value"), "")
+        Dim tags As List(Of String) = Regex.Matches(list, "<option\b" & TagRest).Select(Function(o) o.Value).ToList()
+        Dim chosen As String = If(tags.FirstOrDefault(Function(t) Attr(t, "selected") IsNot Nothing), tags.FirstOrDefault())
+        Return If(chosen Is Nothing, "", Attr(chosen, "value"))
     End Function
 
     ''' <summary>The text of the element with that id, tags left out.</summary>
@@ -91,6 +95,14 @@ Public Class PageClient
     Public Function Shown(ByVal id As String) As Boolean
         Dim t As String = Tag(id)
         Return t <> "" AndAlso Not t.Contains("display:none") AndAlso Not t.Contains("disabled=""disabled""")
+    End Function
+
+    ''' <summary>The cell texts of each row that tr1 or tr2 holds.</summary>
+    Public Function Rows(ByVal id As String) As List(Of String())
+        Dim block As String = Regex.Match(Html, "<span id=""" & id & """>(.*?)</span>", RegexOptions.Singleline).Groups(1).Value
+        Return Regex.Matches(block, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Select(
+            Function(r) Regex.Matches(r.Groups(1).Value, "<td[^>]*>(.*?)</td>", RegexOptions.Singleline).Select(
+                Function(c) WebUtility.HtmlDecode(Regex.Replace(c.Groups(1).Value, "<[^>]*>", "")).Trim()).ToArray()).ToList()
     End Function
 
     Public Function Query(ByVal name As String) As String
