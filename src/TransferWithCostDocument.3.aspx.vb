@@ -242,7 +242,7 @@ Partial Class Inventory_TransferWithCostDocument
 
 
                 ' Set again after UnitName below, so the box always ends up holding the line's
-                ' stored discount.
+                ' discount.
                 txtDiscount.Text = DiscountValue.ToString(formatObject.CurrencyFormat, InvC)
                 UnitName(FocusControl.Price, DocDetailID, dtListEditMaterial(0).MaterialID, UnitID, tmpDocumentShopType)
                 txtDiscount.Text = DiscountValue.ToString(formatObject.CurrencyFormat, InvC)

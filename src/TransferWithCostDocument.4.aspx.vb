@@ -353,14 +353,14 @@ Partial Class Inventory_TransferWithCostDocument
 
                 txtDiscount.Text = decDisc.ToString(formatObject.CurrencyFormat, InvC)
 
-                ' After a change to Amount, Price, Discount, its type or VAT, the price typed in the box is
-                ' kept and the total is recomputed from it. CDec fails if that text is empty or
+                ' After a change to Amount, Price, Discount, its type or VAT, the price typed in the
+                ' box is kept and the total is recomputed from it. CDec fails if that text is empty or
                 ' not numeric. In every other case the stored line price is loaded into the box.
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.isDiscount, FocusControl.VAT
                         decPricePerUnit = CDec(txtPricePerUnit.Text)
-                        ' decDisc comes from the stored line, while bDiscount comes from the
-                        ' posted dropdown.
+                        ' decDisc comes from the discount box, and bDiscount from the posted
+                        ' dropdown.
                         decTotalPrice = objInv.CalculateMaterialTotalPrice(decAmount, decPricePerUnit, decDisc, bDiscount, iVAT)
                     Case Else
                         txtPricePerUnit.Text = decPricePerUnit

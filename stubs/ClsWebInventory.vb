@@ -110,7 +110,7 @@ Namespace ClsWebInventory
             End Function
 
             Public Shared Function Month(ByVal langID As Integer) As List(Of DropDownListDate_Data)
-                Dim names() As String = CultureInfo.GetCultureInfo(If(langID = 1, "th-TH", "en-US")).DateTimeFormat.MonthNames
+                Dim names() As String = If(langID = 1, ThaiMonths, CultureInfo.GetCultureInfo("en-US").DateTimeFormat.MonthNames)
                 Dim list As List(Of DropDownListDate_Data) = Blank()
                 For m As Integer = 1 To 12
                     list.Add(New DropDownListDate_Data With {.Value = m, .Text = names(m - 1)})
@@ -125,6 +125,10 @@ Namespace ClsWebInventory
                 Next
                 Return list
             End Function
+
+            ' Mono's culture data has no Thai month names.
+            Private Shared ReadOnly ThaiMonths() As String = {"มกราคม", "กุมภาพันธ์", "มีนาคม", "เมษายน", "พฤษภาคม", "มิถุนายน",
+                "กรกฎาคม", "สิงหาคม", "กันยายน", "ตุลาคม", "พฤศจิกายน", "ธันวาคม"}
 
             Private Shared Function Blank() As List(Of DropDownListDate_Data)
                 Return New List(Of DropDownListDate_Data) From {New DropDownListDate_Data With {.Value = -1, .Text = "--"}}
