@@ -350,7 +350,7 @@ Namespace POSInventoryPOROModule
         Private Function FillCompare(ByVal data As DocumentWithCompareMaterial_Data) As Boolean
             Dim doc As Document_Data = data.MainDocument
             Dim requested As Dictionary(Of Integer, Decimal) = SmallAmounts("l.DocumentID = @ref", doc)
-            Dim moved As Dictionary(Of Integer, Decimal) = SmallAmounts("d.DocumentRefID = @ref AND d.DocumentTypeID = 46 AND d.DocumentStatus = 2 AND d.DocumentID <> @doc", doc)
+            Dim moved As Dictionary(Of Integer, Decimal) = SmallAmounts("d.DocumentRefID = @ref AND d.DocumentTypeID = @type AND d.DocumentStatus = @approved AND d.DocumentID <> @doc", doc)
             data.CompareWithMaterialList = New List(Of CompareMaterial_Data)
             For Each line As DocDetail_Data In doc.DocDetailList
                 Dim item As New CompareMaterial_Data
@@ -366,7 +366,8 @@ Namespace POSInventoryPOROModule
 
         Private Function SmallAmounts(ByVal where As String, ByVal doc As Document_Data) As Dictionary(Of Integer, Decimal)
             Return (From r As DataRow In db.List("SELECT l.MaterialID, SUM(" & SmallAmountSql & ") AS Small FROM docdetail l JOIN document d ON d.DocumentID = l.DocumentID" & UnitJoin &
-                                                 "WHERE " & where & " GROUP BY l.MaterialID", cnn, P("@ref", doc.DocumentRefID), P("@doc", doc.DocumentID)).Rows).
+                                                 "WHERE " & where & " GROUP BY l.MaterialID", cnn, P("@ref", doc.DocumentRefID), P("@doc", doc.DocumentID),
+                                                 P("@type", DocumentType.TransferWithCostDocument), P("@approved", eDocumentStatus.Approved)).Rows).
                     ToDictionary(Function(r) CInt(r("MaterialID")), Function(r) CDec(r("Small")))
         End Function
 

@@ -61,8 +61,7 @@ Public Class LineTests
         Assert.Equal("395.00", page.Text("lbNetPrice"))
         Assert.Equal("6.42", page.Text("lbTotalVAT"))
         Assert.Equal("398.15", page.Text("lbGrandTotal"))
-        Dim link As String = WebUtility.HtmlDecode(Regex.Matches(page.Html, "href=""TransferWithCostDocument.aspx\?([^""]*)""")(1).Groups(1).Value)
-        page.Open(query:=link)
+        page.Open(query:=Steps.EditLink(page, 1))
         Assert.Equal("2", page.Selected("ddlDiscount"))
         Assert.Equal("48.15", page.Text("lbTotal"))
     End Sub
@@ -76,11 +75,8 @@ Public Class LineTests
 
     <Fact>
     Public Sub EditedLineIsReplacedInItsPlace()
-        Dim page As PageClient = Steps.NewSavedDocument()
-        For Each code As String In {"M001", "M002", "M003"}
-            Steps.AddLine(page, code, "1")
-        Next
-        Dim link As String = WebUtility.HtmlDecode(Regex.Matches(page.Html, "href=""TransferWithCostDocument.aspx\?([^""]*)""")(1).Groups(1).Value)
+        Dim page As PageClient = Steps.NewDocumentWithLines("M001", "M002", "M003")
+        Dim link As String = Steps.EditLink(page, 1)
         page.Open(query:=link)
         Assert.Equal("M002", page.Value("txtCode"))
         Assert.Equal("M001", page.Rows("tr1").Single()(2))
@@ -100,10 +96,7 @@ Public Class LineTests
 
     <Fact>
     Public Sub CheckedLinesAreDeleted()
-        Dim page As PageClient = Steps.NewSavedDocument()
-        For Each code As String In {"M001", "M002", "M003"}
-            Steps.AddLine(page, code, "1")
-        Next
+        Dim page As PageClient = Steps.NewDocumentWithLines("M001", "M002", "M003")
         Dim ids As List(Of String) = Regex.Matches(page.Html, "name=""chk"" value=""(\d+)""").Select(Function(m) m.Groups(1).Value).ToList()
         page.PostBack("btnDelete", "chk", ids(0) & "," & ids(2))
         Assert.Equal({"M002"}, page.Rows("tr1").Select(Function(r) r(2)).ToArray())

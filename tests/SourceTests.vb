@@ -21,8 +21,7 @@ Public Class SourceTests
     ''' <summary>A saved document from the request in the compare form, with the line of M001 (10 bags asked) set to an amount.</summary>
     Private Shared Function CompareDocument(ByVal requestStatus As String, ByVal amount As String) As PageClient
         Dim page As PageClient = New PageClient().Open(FromRequest & requestStatus).PostBack("btnSave")
-        Dim link As String = WebUtility.HtmlDecode(Regex.Match(page.Html, "href=""TransferWithCostDocument.aspx\?([^""]*)""").Groups(1).Value)
-        Return page.Open(query:=link).PostBack("txtAmount", "txtAmount", amount).PostBack("btnSaveMaterial")
+        Return page.Open(query:=Steps.EditLink(page, 0)).PostBack("txtAmount", "txtAmount", amount).PostBack("btnSaveMaterial")
     End Function
 
     <Fact>

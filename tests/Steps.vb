@@ -15,6 +15,20 @@ Public Module Steps
         Return page.PostBack("txtCode", "txtCode", code).PostBack("btnSaveMaterial", "txtAmount", amount)
     End Function
 
+    ''' <summary>A saved document with one of each of these materials.</summary>
+    Public Function NewDocumentWithLines(ParamArray ByVal codes() As String) As PageClient
+        Dim page As PageClient = NewSavedDocument()
+        For Each code As String In codes
+            AddLine(page, code, "1")
+        Next
+        Return page
+    End Function
+
+    ''' <summary>The query string of the edit link (the material code) of a line.</summary>
+    Public Function EditLink(ByVal page As PageClient, ByVal line As Integer) As String
+        Return WebUtility.HtmlDecode(Regex.Matches(page.Html, "href=""TransferWithCostDocument.aspx\?([^""]*)""")(line).Groups(1).Value)
+    End Function
+
     Public Function DocumentStatus(ByVal page As PageClient) As Integer
         Return CInt(Db.Scalar("SELECT DocumentStatus FROM document WHERE DocumentID = @p0", page.Value("hdfDocumentID")))
     End Function
