@@ -346,7 +346,7 @@ Namespace POSInventoryPOROModule
             Return SearchWorkingDocumentForThisStaff(staffID, typeID, have, data.MainDocument, result) AndAlso FillCompare(data)
         End Function
 
-        ''' <summary>One entry per line: what the request asked, what other approved transfers of it moved, and what is left.</summary>
+        ''' <summary>One entry per line: what the request asked, and what it still asks for once other approved transfers of it have moved their part.</summary>
         Private Function FillCompare(ByVal data As DocumentWithCompareMaterial_Data) As Boolean
             Dim doc As Document_Data = data.MainDocument
             Dim requested As Dictionary(Of Integer, Decimal) = SmallAmounts("l.DocumentID = @ref", doc)
@@ -355,8 +355,10 @@ Namespace POSInventoryPOROModule
             For Each line As DocDetail_Data In doc.DocDetailList
                 Dim item As New CompareMaterial_Data
                 requested.TryGetValue(line.MaterialID, item.OriginalSmallAmount)
-                moved.TryGetValue(line.MaterialID, item.RequestSmallAmount)
-                item.MainMaterialData.UnitSmallAmount = item.OriginalSmallAmount - item.RequestSmallAmount
+                Dim movedSmall As Decimal
+                moved.TryGetValue(line.MaterialID, movedSmall)
+                item.RequestSmallAmount = item.OriginalSmallAmount - movedSmall
+                item.MainMaterialData.UnitSmallAmount = item.RequestSmallAmount
                 item.MainMaterialData.UnitRatio = 1 / line.SmallPerUnit
                 item.OriginalDisplayAmount = item.OriginalSmallAmount * item.MainMaterialData.UnitRatio
                 data.CompareWithMaterialList.Add(item)

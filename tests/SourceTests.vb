@@ -46,8 +46,10 @@ Public Class SourceTests
                 Dim page As PageClient = New PageClient().Open(FromRequest & "3").PostBack("btnSave")
                 Assert.True(page.Shown("thRequestAmount"))
                 Dim rows As List(Of String()) = page.Rows("tr1")
-                Assert.Equal({"M001", "10.00", "6", "10.00"}, {rows(0)(2), rows(0)(4), rows(0)(5), rows(0)(7)})
+                Assert.Equal({"M001", "10.00", "4", "10.00"}, {rows(0)(2), rows(0)(4), rows(0)(5), rows(0)(7)})
                 Assert.Contains("color:red", page.Html)
+                page.Open(query:=Steps.EditLink(page, 0))
+                Assert.Equal({rows(0)(4), "4.00", "6.00"}, {page.Text("lblOriginalRequestAmount"), page.Text("lbRequestAmount"), page.Value("hdfCompareRequestAmount")})
                 first.PostBack("btnCancelDocment")
             End Sub)
     End Sub
