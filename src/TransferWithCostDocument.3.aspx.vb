@@ -144,7 +144,7 @@ Partial Class Inventory_TransferWithCostDocument
                         End If
 
                         sb.Append(" <td style=""text-align:left;"">" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).MaterialName) & "</td>")
-                        sb.Append("<td>" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).ExtraText1) & "</td>")
+                        sb.Append("<td>" & docTransferData.DocDetailList(i).ExtraText1 & "</td>")
                         sb.Append("<td style=""text-align:center;"">" & docTransferData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         sb.Append("<td style=""text-align:left;"">" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).UnitName) & "</td>")
                         sb.Append("<td style=""text-align:right;"">" & docTransferData.DocDetailList(i).PricePerUnit.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
@@ -190,7 +190,7 @@ Partial Class Inventory_TransferWithCostDocument
                         End If
 
                         sb_row2.Append(" <td style=""text-align:left;"">" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).MaterialName) & "</td>")
-                        sb_row2.Append("<td>" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).ExtraText1) & "</td>")
+                        sb_row2.Append("<td>" & docTransferData.DocDetailList(i).ExtraText1 & "</td>")
                         sb_row2.Append("<td style=""text-align:center;"">" & docTransferData.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         sb_row2.Append("<td style=""text-align:left;"">" & System.Web.HttpUtility.HtmlEncode(docTransferData.DocDetailList(i).UnitName) & "</td>")
                         sb_row2.Append("<td style=""text-align:right;"">" & docTransferData.DocDetailList(i).PricePerUnit.ToString(formatObject.CurrencyFormat, InvC) & "</td>")

@@ -208,7 +208,7 @@ Partial Class Inventory_TransferWithCostDocument
                             Case Else
                                 trBuilderMat.Append(" <td style=""text-align:center;"">" & decRequestAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         End Select
-                        trBuilderMat.Append("<td>" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).ExtraText1) & "</td>")
+                        trBuilderMat.Append("<td>" & docTransferCompareData.MainDocument.DocDetailList(i).ExtraText1 & "</td>")
                         trBuilderMat.Append("<td style=""text-align:center;"">" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "<input name=""hdf_m_" & i & """ type=""hidden"" id=""hdf_m_" & i & """ value=""" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & """></td>")
 
                         trBuilderMat.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).UnitName) & "</td>")
@@ -276,7 +276,7 @@ Partial Class Inventory_TransferWithCostDocument
                                 End Select
                         End Select
                         trBuilderDoc.Append(" <td style=""text-align:center;"">" & (docTransferCompareData.CompareWithMaterialList(i).OriginalSmallAmount * docTransferCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
-                        trBuilderDoc.Append("<td>" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).ExtraText1) & "</td>")
+                        trBuilderDoc.Append("<td>" & docTransferCompareData.MainDocument.DocDetailList(i).ExtraText1 & "</td>")
                         trBuilderDoc.Append("<td style=""text-align:center;"">" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "<input name=""hdf_m_" & i & """ type=""hidden"" id=""hdf_m_" & i & """ value=""" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & """></td>")
 
                         trBuilderDoc.Append("<td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).UnitName) & "</td>")

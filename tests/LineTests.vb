@@ -55,6 +55,7 @@ Public Class LineTests
         Dim rows As List(Of String()) = page.Rows("tr1")
         Assert.Equal({"M001", "Rice 5 kg", "2.00", "Bag", "150.00", "0.00", "N", "300.00"}, rows(0).Skip(2).Take(9).Where(Function(c, i) i <> 2).ToArray())
         Assert.Equal({"Bottle", "25.00", "5.00", "V", "48.15"}, rows(1).Skip(6).Take(5).ToArray())
+        Assert.Contains("<td><span style=""color:blue;"">" & Db.Stock(1, 2).ToString("#,##0.00") & " Bottle</span></td>", page.Html)
         Assert.Equal({"Bottle", "52.00", "2.00", "E", "50.00"}, rows(2).Skip(6).Take(5).ToArray())
         Assert.Equal("402.00", page.Text("lbSubTotal"))
         Assert.Equal("7.00", page.Text("lbDiscount"))

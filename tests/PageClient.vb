@@ -97,9 +97,9 @@ Public Class PageClient
         Return t <> "" AndAlso Not t.Contains("display:none") AndAlso Not t.Contains("disabled=""disabled""")
     End Function
 
-    ''' <summary>The cell texts of each row that tr1 or tr2 holds.</summary>
+    ''' <summary>The cell texts of each row that tr1 or tr2 holds (its span ends where the table's next row starts).</summary>
     Public Function Rows(ByVal id As String) As List(Of String())
-        Dim block As String = Regex.Match(Html, "<span id=""" & id & """>(.*?)</span>", RegexOptions.Singleline).Groups(1).Value
+        Dim block As String = Regex.Match(Html, "<span id=""" & id & """>(.*?)</span>\s*<tr\b", RegexOptions.Singleline).Groups(1).Value
         Return Regex.Matches(block, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Select(
             Function(r) Regex.Matches(r.Groups(1).Value, "<td[^>]*>(.*?)</td>", RegexOptions.Singleline).Select(
                 Function(c) WebUtility.HtmlDecode(Regex.Replace(c.Groups(1).Value, "<[^>]*>", "")).Trim()).ToArray()).ToList()
