@@ -42,8 +42,9 @@ Partial Class Inventory_TransferWithCostDocument
         Dim decDefaultUnitRatio As Decimal
 
         ' The loop below sets ddlDiscount back to 1 for every line, so the posted discount type
-        ' has to be read here first. Value 2 is the one the code pairs with DiscountPercent, so
-        ' bDiscount is True for a percent discount and False otherwise.
+        ' has to be read here first, and the edit row's type is set again after the loop. Value 2
+        ' is the one the code pairs with DiscountPercent, so bDiscount is True for a percent
+        ' discount and False otherwise.
         If ddlDiscount.SelectedValue = 2 Then
             bDiscount = True
         End If
@@ -139,10 +140,11 @@ Partial Class Inventory_TransferWithCostDocument
                     Else
                         decTotalPrice = CDec(docTransferCompareData.MainDocument.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC))
                     End If
-                    ' A postback from a field of the edit row keeps what was typed there.
+                    ' A postback from a field of the edit row keeps what was typed there; a box that
+                    ' does not hold a number counts as 0, as in the add row.
                     If actionBy <> FocusControl.Initail Then
-                        decAmount = CDec(txtAmount.Text)
-                        decDisc = CDec(txtDiscount.Text)
+                        If IsNumeric(txtAmount.Text) Then decAmount = CDec(txtAmount.Text) Else decAmount = 0
+                        If IsNumeric(txtDiscount.Text) Then decDisc = CDec(txtDiscount.Text) Else decDisc = 0
                         iVAT = ddlVAT.SelectedValue
                         iUnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
                     End If
@@ -153,7 +155,8 @@ Partial Class Inventory_TransferWithCostDocument
                     ' row are named with the same index.
                     hdfIndexList.Value = i
 
-                    ddlDiscount.SelectedValue = 1
+                    ' On the first load the edited line's own discount type counts.
+                    If actionBy = FocusControl.Initail Then bDiscount = (ddlDiscount.SelectedValue = 2)
                 Else
                     ddlDiscount.SelectedValue = 1
                     sErrColor = ""
@@ -266,16 +269,19 @@ Partial Class Inventory_TransferWithCostDocument
                             trBuilderDoc.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialCode) & "</td>")
                         End If
                         trBuilderDoc.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialName) & "</td>")
-                        ' Rows after the edited line show the original amount in this position,
-                        ' where rows before it show the request amount.
+                        ' The same amount cells as the rows before the edited line.
                         Select Case docTransferCompareData.MainDocument.DocumentRefStatus
                             Case 3, 4
                                 Select Case docTransferCompareData.MainDocument.CountNoForCompare
                                     Case Is > 1
                                         trBuilderDoc.Append(" <td style=""text-align:center;"">" & (docTransferCompareData.CompareWithMaterialList(i).OriginalSmallAmount * docTransferCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
+                                        trBuilderDoc.Append(" <td style=""text-align:center;"">" & ((docTransferCompareData.CompareWithMaterialList(i).OriginalSmallAmount * docTransferCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) - (docTransferCompareData.CompareWithMaterialList(i).RequestSmallAmount * docTransferCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC)) & "</td>")
+                                    Case Else
+                                        trBuilderDoc.Append(" <td style=""text-align:center;"">" & decRequestAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                                 End Select
+                            Case Else
+                                trBuilderDoc.Append(" <td style=""text-align:center;"">" & decRequestAmount.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         End Select
-                        trBuilderDoc.Append(" <td style=""text-align:center;"">" & (docTransferCompareData.CompareWithMaterialList(i).OriginalSmallAmount * docTransferCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         trBuilderDoc.Append("<td>" & docTransferCompareData.MainDocument.DocDetailList(i).ExtraText1 & "</td>")
                         trBuilderDoc.Append("<td style=""text-align:center;"">" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "<input name=""hdf_m_" & i & """ type=""hidden"" id=""hdf_m_" & i & """ value=""" & docTransferCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & """></td>")
 
@@ -325,6 +331,7 @@ Partial Class Inventory_TransferWithCostDocument
         '--> ตอนแก้เเต่ละ row ต้องส่ง FocusControl.Initail เสมอ ก่อน action ที่เเท้จริง
         If bolDocDetailEdit = True Then
             trEdit.Style.Add("display", "")
+            ddlDiscount.SelectedValue = If(bDiscount, 2, 1)
 
             Dim arrayMaterialCode As List(Of POSINV.ListMaterialDetail_Data)
             ' Only the first match returned by the search is used.
@@ -354,11 +361,11 @@ Partial Class Inventory_TransferWithCostDocument
                 txtDiscount.Text = decDisc.ToString(formatObject.CurrencyFormat, InvC)
 
                 ' After a change to Amount, Price, Discount, its type or VAT, the price typed in the
-                ' box is kept and the total is recomputed from it. CDec fails if that text is empty or
-                ' not numeric. In every other case the stored line price is loaded into the box.
+                ' box is kept and the total is recomputed from it; text that is empty or not numeric
+                ' counts as 0. In every other case the stored line price is loaded into the box.
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.isDiscount, FocusControl.VAT
-                        decPricePerUnit = CDec(txtPricePerUnit.Text)
+                        If IsNumeric(txtPricePerUnit.Text) Then decPricePerUnit = CDec(txtPricePerUnit.Text) Else decPricePerUnit = 0
                         ' decDisc comes from the discount box, and bDiscount from the posted
                         ' dropdown.
                         decTotalPrice = objInv.CalculateMaterialTotalPrice(decAmount, decPricePerUnit, decDisc, bDiscount, iVAT)

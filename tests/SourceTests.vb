@@ -42,14 +42,17 @@ Public Class SourceTests
     Public Sub CompareFormShowsTheLastRequestForStatesThreeAndFour()
         Db.WithSetting("documenttype", "IsUseCompareForm", 1,
             Sub()
-                Dim first As PageClient = CompareDocument("3", "4").PostBack("btnAppove")
+                Dim first As PageClient = CompareDocument("3", "4")
+                first.Open(query:=Steps.EditLink(first, 1)).PostBack("txtAmount", "txtAmount", "1").PostBack("btnSaveMaterial").PostBack("btnAppove")
                 Dim page As PageClient = New PageClient().Open(FromRequest & "3").PostBack("btnSave")
                 Assert.True(page.Shown("thRequestAmount"))
                 Dim rows As List(Of String()) = page.Rows("tr1")
                 Assert.Equal({"M001", "10.00", "4", "10.00"}, {rows(0)(2), rows(0)(4), rows(0)(5), rows(0)(7)})
+                Assert.Equal({"M002", "2.00", "1"}, {rows(1)(2), rows(1)(4), rows(1)(5)})
                 Assert.Contains("color:red", page.Html)
                 page.Open(query:=Steps.EditLink(page, 0))
                 Assert.Equal({rows(0)(4), "4.00", "6.00"}, {page.Text("lblOriginalRequestAmount"), page.Text("lbRequestAmount"), page.Value("hdfCompareRequestAmount")})
+                Assert.Equal(rows(1).Take(6), page.Rows("tr2").Single().Take(6))
                 first.PostBack("btnCancelDocment")
             End Sub)
     End Sub
@@ -66,6 +69,20 @@ Public Class SourceTests
                         page.PostBack("btnSaveMaterial", "txtAmount", "11")
                         Assert.Equal(11D, CDec(Db.Scalar("SELECT Amount FROM docdetail WHERE DocumentID = @p0 AND MaterialID = 1", page.Value("hdfDocumentID"))))
                     End Sub)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CompareFormEditRowKeepsWhatWasTyped()
+        Db.WithSetting("documenttype", "IsUseCompareForm", 1,
+            Sub()
+                Dim page As PageClient = New PageClient().Open(FromRequest & "2").PostBack("btnSave")
+                Dim link As String = Steps.EditLink(page, 0)
+                page.Open(query:=link).PostBack("txtDiscount", "txtDiscount", "10").PostBack("ddlDiscount", "ddlDiscount", "2")
+                Assert.Equal({"2", "1,350.00"}, {page.Selected("ddlDiscount"), page.Text("lbTotal")})
+                page.PostBack("btnSaveMaterial").Open(query:=link)
+                Assert.Equal({"2", "1,350.00"}, {page.Selected("ddlDiscount"), page.Text("lbTotal")})
+                Assert.Equal("0.00", page.PostBack("txtPricePerUnit", "txtPricePerUnit", "x").Text("lbTotal"))
             End Sub)
     End Sub
 
