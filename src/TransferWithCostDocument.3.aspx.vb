@@ -100,10 +100,11 @@ Partial Class Inventory_TransferWithCostDocument
                         ddlDiscount.SelectedValue = 2
                     End If
                     MaterialNetPrice = docTransferData.DocDetailList(i).MaterialNetPrice
-                    ' A postback from a field of the edit row keeps what was typed there.
+                    ' A postback from a field of the edit row keeps what was typed there; a box that
+                    ' does not hold a number counts as 0, as in the add row.
                     If actionBy <> FocusControl.Initail Then
-                        Amount = CDec(txtAmount.Text)
-                        DiscountValue = CDec(txtDiscount.Text)
+                        If IsNumeric(txtAmount.Text) Then Amount = CDec(txtAmount.Text) Else Amount = 0
+                        If IsNumeric(txtDiscount.Text) Then DiscountValue = CDec(txtDiscount.Text) Else DiscountValue = 0
                         ddlDiscount.SelectedValue = If(postedPercent, 2, 1)
                         MaterialVATType = ddlVAT.SelectedValue
                         UnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
@@ -249,10 +250,10 @@ Partial Class Inventory_TransferWithCostDocument
                 ddlVAT.SelectedValue = MaterialVATType
                 Select Case actionBy
                     ' When the postback came from one of these fields, the price is taken from the
-                    ' price box, as the other values were taken from theirs. CDec throws if that
-                    ' text is not numeric.
+                    ' price box, as the other values were taken from theirs; text that is not
+                    ' numeric counts as 0.
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.isDiscount, FocusControl.VAT
-                        UnitPrice = CDec(txtPricePerUnit.Text)
+                        If IsNumeric(txtPricePerUnit.Text) Then UnitPrice = CDec(txtPricePerUnit.Text) Else UnitPrice = 0
                         MaterialNetPrice = objInv.CalculateMaterialTotalPrice(Amount, UnitPrice, DiscountValue, isDiscount, MaterialVATType)
 
 

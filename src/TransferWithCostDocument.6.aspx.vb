@@ -107,10 +107,9 @@ Partial Class Inventory_TransferWithCostDocument
             searchCode = materialCode
         End If
 
-        ' Both boxes must hold numbers here; CDec throws on any other text before any check is
-        ' made.
-        amount = CDec(txtAmount.Text)
-        discount = CDec(txtDiscount.Text)
+        ' A box that does not hold a number leaves its value at 0.
+        If IsNumeric(txtAmount.Text) Then amount = CDec(txtAmount.Text)
+        If IsNumeric(txtDiscount.Text) Then discount = CDec(txtDiscount.Text)
 
         If (LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), Request.QueryString("OldDocumentShopID"), Request.QueryString("OldDocumentID"), result)) Then
             DisableButton()
@@ -374,17 +373,23 @@ Partial Class Inventory_TransferWithCostDocument
 
     Public Function SaveDocument(ByRef resultText As String) As Boolean
         Dim newDocData As Document_Data
-        ' The selected day must exist in that month and year, or the Date constructor throws
-        ' ArgumentOutOfRangeException. For example, 30 with month 2 throws.
-        Dim newDocumentDate As New Date(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlDay.SelectedValue)
+        Dim newDocumentDate As Date
         Dim invDueDate As Date
-        ' All three due-date lists must be above -1, or the due date becomes Nothing, which for a
-        ' VB Date is 1 January of year 1. The And operator evaluates all three comparisons.
-        If (RdoDues_DdlDay.SelectedValue > -1 And RdoDues_DdlMonth.SelectedValue > -1 And RdoDues_DdlYear.SelectedValue > -1) Then
-            invDueDate = New Date(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlDay.SelectedValue)
-        Else
-            invDueDate = Nothing
-        End If
+        ' A selected day that the month and year do not have, such as 30 with month 2, makes the
+        ' Date constructor throw; the save is then refused with its message.
+        Try
+            newDocumentDate = New Date(RdoDocs_DdlYear.SelectedValue, RdoDocs_DdlMonth.SelectedValue, RdoDocs_DdlDay.SelectedValue)
+            ' All three due-date lists must be above -1, or the due date becomes Nothing, which for a
+            ' VB Date is 1 January of year 1. The And operator evaluates all three comparisons.
+            If (RdoDues_DdlDay.SelectedValue > -1 And RdoDues_DdlMonth.SelectedValue > -1 And RdoDues_DdlYear.SelectedValue > -1) Then
+                invDueDate = New Date(RdoDues_DdlYear.SelectedValue, RdoDues_DdlMonth.SelectedValue, RdoDues_DdlDay.SelectedValue)
+            Else
+                invDueDate = Nothing
+            End If
+        Catch ex As ArgumentOutOfRangeException
+            resultText = ex.Message
+            Return False
+        End Try
 
         Dim newInvNote As String = txtNote.Text
         ' Every single quote and equals sign is removed from the note, so "A'=B" is stored as

@@ -150,7 +150,7 @@ Partial Class Inventory_TransferWithCostDocument
                 End If
             End If
         Catch ex As Exception
-
+            msgResponse.Text = ex.Message
         End Try
     End Sub
 

@@ -28,6 +28,10 @@ Public Class LifeCycleTests
         Assert.Contains("Created by: </span><span>Somchai  Jaidee", page.Html)
         Assert.Contains("Updated by: </span><span>Somchai  Jaidee", page.Html)
         Assert.True(page.Shown("btnAppove"))
+
+        page.PostBack("btnSave", "RdoDues_DdlDay", "31", "RdoDues_DdlMonth", "2")
+        Assert.NotEqual("", page.Text("msgResponse"))
+        Assert.Equal(due, CDate(Db.Scalar("SELECT DueDate FROM document WHERE DocumentID = @p0", page.Value("hdfDocumentID"))))
     End Sub
 
     <Fact>

@@ -37,6 +37,8 @@ Public Class LineTests
         page.PostBack("ddlVAT", "ddlVAT", "2")
         Assert.Equal("462.24", page.Text("lbTotal"))
         Assert.Contains("WebForm_AutoFocus('btnSaveMaterial')", page.Html)
+        page.PostBack("txtAmount", "txtAmount", "")
+        Assert.Equal({"0.00", "0.00"}, {page.Value("txtAmount"), page.Text("lbTotal")})
     End Sub
 
     <Fact>
@@ -72,6 +74,9 @@ Public Class LineTests
         Dim page As PageClient = Steps.AddLine(Steps.NewSavedDocument(), "M003", CStr(Db.Stock(1, 3) + 1))
         Assert.Contains("alert('! สต๊อกสินค้าไม่เพียงพอ", page.Html)
         Assert.Equal(0L, CLng(Db.Scalar("SELECT COUNT(*) FROM docdetail WHERE DocumentID = @p0", page.Value("hdfDocumentID"))))
+        page.PostBack("btnSaveMaterial", "txtAmount", "1", "txtPricePerUnit", "100000000000000")
+        Assert.Contains("PricePerUnit", page.Text("msgResponse"))
+        Assert.Equal(0L, CLng(Db.Scalar("SELECT COUNT(*) FROM docdetail WHERE DocumentID = @p0", page.Value("hdfDocumentID"))))
     End Sub
 
     <Fact>
@@ -90,7 +95,8 @@ Public Class LineTests
         Assert.Equal({"M001", "M002", "M003"}, page.Rows("tr1").Select(Function(r) r(2)).ToArray())
         Assert.Equal("4.00", page.Rows("tr1")(1)(5))
 
-        page.Open(query:=link).PostBack("txtAmount", "txtAmount", "9").PostBack("btnCancelMaterial")
+        Assert.Equal("0.00", page.Open(query:=link).PostBack("txtPricePerUnit", "txtPricePerUnit", "x").Text("lbTotal"))
+        page.PostBack("txtAmount", "txtAmount", "9").PostBack("btnCancelMaterial")
         Assert.Equal("2", page.Query("Action"))
         Assert.Equal("4.00", page.Rows("tr1")(1)(5))
     End Sub
