@@ -18,8 +18,6 @@ Partial Class Inventory_TransferWithCostDocument
     ''' <param name="actionBy">ให้ Focus Control ในกรณี Normal Form เท่านั้น</param>
     Public Sub ShowReport_CompareDocument(ByVal actionBy As FocusControl)
         Dim iRowCounter As Integer = 0
-        Dim sEven As String = ""
-        Dim sStyle As String = ""
 
         Dim bolDocDetailEdit As Boolean = False
         Dim strSearch As String = ""
@@ -37,7 +35,6 @@ Partial Class Inventory_TransferWithCostDocument
         Dim bDiscount As Boolean = False
         Dim iDocDetailID As Integer = 0
 
-        Dim strUnitName As String
         Dim intDefaultUnitBal As Integer = 0
         Dim decDefaultUnitRatio As Decimal
 
@@ -148,7 +145,6 @@ Partial Class Inventory_TransferWithCostDocument
                         iVAT = ddlVAT.SelectedValue
                         iUnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
                     End If
-                    strUnitName = docTransferCompareData.MainDocument.DocDetailList(i).UnitName
                     intDefaultUnitBal = -1
 
                     ' This holds the list index, not the DocDetailID. The hidden inputs in each
@@ -173,14 +169,14 @@ Partial Class Inventory_TransferWithCostDocument
                         ' iRowCounter is shared by both builders, so row striping carries on
                         ' across the edit row.
                         If iRowCounter = 0 Then
-                            trBuilderMat.Append("<tr class=""row1""" & sEven & sErrColor & ">")
+                            trBuilderMat.Append("<tr class=""row1""" & sErrColor & ">")
                             iRowCounter = 1
                         Else
-                            trBuilderMat.Append("<tr class=""row0""" & sEven & sErrColor & ">")
+                            trBuilderMat.Append("<tr class=""row0""" & sErrColor & ">")
                             iRowCounter = 0
                         End If
 
-                        trBuilderMat.Append("<td style=""text-align:center;"">" & CStr(i + 1) & "</td>")
+                        trBuilderMat.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>")
 
                         If decRequestAmount <> docTransferCompareData.MainDocument.DocDetailList(i).Amount Then
                             trBuilderMat.Append("<td style=""text-align:center;""><img src=""../Images/crossbl.gif"" /></td>")
@@ -249,14 +245,14 @@ Partial Class Inventory_TransferWithCostDocument
                         End If
 
                         If iRowCounter = 0 Then
-                            trBuilderDoc.Append("<tr class=""row1""" & sEven & sErrColor & ">")
+                            trBuilderDoc.Append("<tr class=""row1""" & sErrColor & ">")
                             iRowCounter = 1
                         Else
-                            trBuilderDoc.Append("<tr class=""row0""" & sEven & sErrColor & ">")
+                            trBuilderDoc.Append("<tr class=""row0""" & sErrColor & ">")
                             iRowCounter = 0
                         End If
 
-                        trBuilderDoc.Append("<td style=""text-align:center;"">" & CStr(i + 1) & "</td>")
+                        trBuilderDoc.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>")
 
                         If decRequestAmount <> docTransferCompareData.MainDocument.DocDetailList(i).Amount Then
                             trBuilderDoc.Append("<td style=""text-align:center;""><img src=""../Images/crossbl.gif"" /></td>")
@@ -341,7 +337,7 @@ Partial Class Inventory_TransferWithCostDocument
                 btnSaveMaterial.Disabled = False
 
                 txtCode.Text = strCode
-                txtAmount.Text = CDec(decAmount).ToString(formatObject.MaterialQtyFormat, InvC)
+                txtAmount.Text = decAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                 lbMaterialName.Text = Server.HtmlEncode(arrayMaterialCode(0).MaterialName)
                 lbMaterialName.ForeColor = Drawing.Color.Black
 

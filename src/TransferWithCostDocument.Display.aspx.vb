@@ -22,37 +22,6 @@ Partial Class Inventory_TransferWithCostDocument
     Private Sub DisplayDocumentHeaderAndSummary(ByVal dData As Document_Data)
         Dim lComumnQty As Integer = 0
 
-        Dim intCount_Unit As Double = 0
-        Dim intTmp_QtyUnitLargeRatio As Integer = 0
-        Dim intTmp_QtyUnitSmallRatio As Integer = 0
-        Dim strTmp_UnitHTML As String = ""
-
-        Dim strMaterialName As String = ""
-        Dim strMaterialCode As String = ""
-        Dim strMaterialID As String = ""
-
-        Dim deleteByReference As Integer = 0
-        Dim editDocDetailID As String = ""
-
-        Dim strUnitName As String = ""
-        Dim editDocDetailByNormal As Boolean = False
-        Dim editDocDetailByReference As Boolean = False
-        Dim strTmp_AddRowData As String = ""
-
-        Dim sPrice_TextBoxEditing As String = ""
-
-        Dim strReferenceIDOfEditRow As String = ""
-        Dim sTmpPrice As String = ""
-        Dim iTmpMaterialID As Integer = 0
-
-        Dim deStockOnHand As Decimal = 0
-        Dim deTmpQty As Decimal = 0
-        Dim decover_Ratio As Decimal = 0
-        Dim dePrice As Decimal = 0
-        Dim lComumnPrice As Integer = 0
-        Dim isHaveAddDocDetailExpire As Boolean = False
-        Dim deTmp_Price As Decimal = 0
-
         ' Status -1 shows "-". Any other status shows the localized text from the status list, and
         ' if no entry matches, the label keeps its previous text.
         If dData.DocumentStatus = -1 Then
@@ -147,9 +116,6 @@ Partial Class Inventory_TransferWithCostDocument
             lbTotalVAT.Text = dData.DocSummary.TotalVAT.ToString(formatObject.CurrencyFormat, InvC)
             lbGrandTotal.Text = dData.DocSummary.GrandTotal.ToString(formatObject.CurrencyFormat, InvC)
         End If
-
-        Dim strHTML_tfoot As String = ""
-
 
         ' The footer cell spans lComumnQty columns. This must match the detail table's column
         ' count for the footer to cover the full width.
@@ -431,8 +397,6 @@ Partial Class Inventory_TransferWithCostDocument
             dData = docTransferData
         End If
 
-        Dim url As String = "window.open('SearchTranferOrRequestDocument.aspx?Action=4&RequestFormID=TransferWithCostDocument&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & "&selInvID=" & ddlInv.SelectedValue & "&selToInvID=" & ddlToInv.SelectedValue & pms_url & "','_blank','location=1,status=1,scrollbars=1,width=1000,height=600')"
-
         ' The message text goes inside single quotes in script, so msgSave, msgDelete, msgApprove
         ' and msgCancel must not contain a single quote.
         btnSave.Attributes.Item("onclick") = "if (! confirm('" & msgSave & "')) return false;"
@@ -549,16 +513,10 @@ Partial Class Inventory_TransferWithCostDocument
 
     Private Function GetUnitValueFromMaterialUnitForDocDetail(ByVal materialUnitForDocDetail As List(Of MaterialUnitForDocDetail_Data), ByVal index As Integer, _
                                                              ByVal strCurrentStockAmount As String, ByVal strDefaultPrice As String) As String
-        Dim result As String
-        Dim strData As String
-
         ' Packs the unit into one list value as "UnitLargeID|stock|price". The stock part is the
         ' HTML span built by the caller. None of the three parts may contain "|", or
         ' RetrieveAllUnitValueFromUnitCombo will split them in the wrong places.
-        strData = materialUnitForDocDetail(index).UnitLargeID & "|" & strCurrentStockAmount & "|" & strDefaultPrice
-
-        result = strData
-        Return result
+        Return materialUnitForDocDetail(index).UnitLargeID & "|" & strCurrentStockAmount & "|" & strDefaultPrice
     End Function
 
     ''' <summary>
@@ -593,20 +551,17 @@ Partial Class Inventory_TransferWithCostDocument
     ''' part is not numeric.
     ''' </summary>
     Private Function RetrieveUnitLargeIDFromUnitCombo(ByVal unitValue As String) As Integer
-        Dim result As Integer
         Dim strCurrentStockAmount As String = ""
         Dim strDefaultPrice As String = ""
         Dim unitLargeID As Integer
 
         RetrieveAllUnitValueFromUnitCombo(unitValue, unitLargeID, strCurrentStockAmount, strDefaultPrice)
-        result = unitLargeID
 
-        Return result
+        Return unitLargeID
     End Function
 
     Private Sub UnitName(ByVal actionby As FocusControl, ByVal editDocDetailID As Integer, ByVal materialID As Integer, ByVal selUnitID As Integer, ByVal ShopID As Integer)
         Dim listMaterialUnit_obj As New List(Of MaterialUnitForDocDetail_Data)
-        Dim str_ActUnitRatio As String = ""
         Dim sValue As String = ""
         Dim sSelUnit As String = ""
         Dim ssPriceleft As String = ""
@@ -738,7 +693,6 @@ Partial Class Inventory_TransferWithCostDocument
             End Select
 
             lbMaterialStock.Text = ssPriceleft
-            lbMaterialName.Text = lbMaterialName.Text
 
             ' hdfMaterialUnitID receives the whole packed "id|stock|price" value, not the bare
             ' unit id. Read it back through RetrieveUnitLargeIDFromUnitCombo.

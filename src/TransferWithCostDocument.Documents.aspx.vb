@@ -280,12 +280,10 @@ Partial Class Inventory_TransferWithCostDocument
         Dim staffData As New Staff_Data
         Dim result As String = ""
 
-        Dim result2 As String = ""
         If (Staffs.StaffInfo(objDB, objCnn, staffId, staffData, result)) Then
             ' On success the first and last names are joined with two spaces. A failed lookup
             ' returns an empty string.
-            result2 = staffData.StaffFirstName & "  " & staffData.StaffLastName
-            Return result2
+            Return staffData.StaffFirstName & "  " & staffData.StaffLastName
         Else
             Return ""
         End If

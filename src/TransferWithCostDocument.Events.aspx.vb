@@ -164,8 +164,6 @@ Partial Class Inventory_TransferWithCostDocument
         Dim msg As String = ""
         Dim DocID As Integer = 0
         Dim DocShopID As Integer = 0
-        Dim dtData As New DataTable
-        Dim Msg_canPass As String = ""
         If Request.QueryString.Item("Action") Is Nothing Or Request.QueryString.Item("Action") = 1 Then
             DocID = hdfDocumentID.Value
             DocShopID = hdfDocumentShopID.Value

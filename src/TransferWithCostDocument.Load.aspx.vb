@@ -311,9 +311,7 @@ Partial Class Inventory_TransferWithCostDocument
     Sub SetLanguage()
         Dim langFileName As String
         Dim langPath As String
-        Dim intLang As Integer  ' ลำได้ของภาษา  เพื่อใช้ใน List
         Try
-            intLang = 0
             langFileName = "Language02.xml"
             langPath = Request.PhysicalApplicationPath
             langPath &= "\Resources\"

@@ -17,24 +17,17 @@ Partial Class Inventory_TransferWithCostDocument
     ''' empty.
     ''' </summary>
     Private Sub ShowReport_NormalDocument(ByVal actionBy As FocusControl)
-        Dim tmpClass As String = ""
-     
-        Dim colorCode As String = ""
         Dim EditMode As Integer = 0
         Dim DocDetailID As Integer = 0
       
-        Dim tmpTotalVolum As String = ""
-        Dim tmpTotalWeight As String = ""
         Dim EditDiscountMaterial As Boolean = False
 
         Dim MaterialCode As String = ""
 
-        Dim MaterialName As String = ""
         Dim UnitID As Integer = 0
         Dim Amount As Decimal = 0
         Dim DiscountValue As Decimal = 0
         Dim UnitPrice As Decimal = 0
-        Dim TotalDiscount As Decimal = 0
         Dim MaterialVATType As Integer = 0
         Dim isDiscount As Boolean = False
         Dim MaterialNetPrice As Decimal = 0
@@ -48,7 +41,6 @@ Partial Class Inventory_TransferWithCostDocument
         Dim sb As New System.Text.StringBuilder
 
         Dim sb_row2 As New System.Text.StringBuilder
-        Dim sb_row3 As New System.Text.StringBuilder
 
         ' Delete is enabled only when the document has at least one line.
         If docTransferData.DocDetailList.Count > 0 Then
@@ -123,10 +115,10 @@ Partial Class Inventory_TransferWithCostDocument
                         ' RowCount is shared by both builders, so the row1/row0 striping continues
                         ' across the edit row.
                         If RowCount = 0 Then
-                            sb.Append("<tr class=""row1""" & tmpClass & ">")
+                            sb.Append("<tr class=""row1"">")
                             RowCount = 1
                         Else
-                            sb.Append("<tr class=""row0""" & tmpClass & ">")
+                            sb.Append("<tr class=""row0"">")
                             RowCount = 0
                         End If
 
@@ -175,10 +167,10 @@ Partial Class Inventory_TransferWithCostDocument
                     Else
 
                         If RowCount = 0 Then
-                            sb_row2.Append("<tr class=""row1""" & tmpClass & ">")
+                            sb_row2.Append("<tr class=""row1"">")
                             RowCount = 1
                         Else
-                            sb_row2.Append("<tr class=""row0""" & tmpClass & ">")
+                            sb_row2.Append("<tr class=""row0"">")
                             RowCount = 0
                         End If
 
