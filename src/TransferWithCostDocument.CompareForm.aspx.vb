@@ -186,7 +186,7 @@ Partial Class Inventory_TransferWithCostDocument
                         ' Material codes link to edit mode only while DocumentStatus is 1. The
                         ' link reloads this page with Action=3, ModeEdit=1 and that line's
                         ' DocDetailID.
-                        If docTransferCompareData.MainDocument.DocumentStatus = 1 Then
+                        If docTransferCompareData.MainDocument.DocumentStatus = POSINV.DataControl.TransferDocument_State.Temporary Then
                             trBuilderMat.Append("<td style=""text-align:left;""><a href=""TransferWithCostDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & docTransferCompareData.MainDocument.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
                             trBuilderMat.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialCode) & "</td>")
@@ -259,7 +259,7 @@ Partial Class Inventory_TransferWithCostDocument
                         Else
                             trBuilderDoc.Append("<td style=""text-align:center;""><img src=""../Images/checkbl.gif"" /></td>")
                         End If
-                        If docTransferCompareData.MainDocument.DocumentStatus = 1 Then
+                        If docTransferCompareData.MainDocument.DocumentStatus = POSINV.DataControl.TransferDocument_State.Temporary Then
                             trBuilderDoc.Append("<td style=""text-align:left;""><a href=""TransferWithCostDocument.aspx?Action=3&ModeEdit=1&DocDetailID=" & docTransferCompareData.MainDocument.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialCode) & "</a></td>")
                         Else
                             trBuilderDoc.Append(" <td style=""text-align:left;"">" & Server.HtmlEncode(docTransferCompareData.MainDocument.DocDetailList(i).MaterialCode) & "</td>")
@@ -316,7 +316,7 @@ Partial Class Inventory_TransferWithCostDocument
 
         'ตรวจสอบ Stataus และ Edit Mode ของ Document เพื่อเปิดหรือปิด Form
 
-        If docTransferCompareData.MainDocument.DocumentStatus <> 1 Then
+        If docTransferCompareData.MainDocument.DocumentStatus <> POSINV.DataControl.TransferDocument_State.Temporary Then
             trEdit.Style.Add("display", "none")
         End If
 

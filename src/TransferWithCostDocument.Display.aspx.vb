@@ -24,7 +24,7 @@ Partial Class Inventory_TransferWithCostDocument
 
         ' Status -1 shows "-". Any other status shows the localized text from the status list, and
         ' if no entry matches, the label keeps its previous text.
-        If dData.DocumentStatus = -1 Then
+        If dData.DocumentStatus = eDocumentStatus.None Then
             lbDocumentStatus.Text = "-"
         Else
             Dim objDocumentStatus As List(Of ClsWebInventory.ListItem_Data) = ClsWebInventory.Documents.Status(langID)

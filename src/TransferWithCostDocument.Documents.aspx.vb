@@ -504,16 +504,16 @@ Partial Class Inventory_TransferWithCostDocument
         Dim haveWorkingDocument As Boolean
         If (docTypeProperty.IsUseCompareForm) Then
             If (objInv.CompareDocument_SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, haveWorkingDocument, docTransferCompareData, resultText)) Then
-                If (docTransferCompareData.MainDocument.DocumentStatus = 0) Then
+                If (docTransferCompareData.MainDocument.DocumentStatus = eDocumentStatus.Construct) Then
                     ' The return value of CancelDocument is not checked, and its message replaces
                     ' resultText.
                     objInv.CancelDocument(docTransferCompareData.MainDocument, resultText)
                     docTransferCompareData = New DocumentWithCompareMaterial_Data
-                    docTransferCompareData.MainDocument.DocumentStatus = -1
+                    docTransferCompareData.MainDocument.DocumentStatus = eDocumentStatus.None
                 End If
             Else
                 docTransferCompareData = New DocumentWithCompareMaterial_Data
-                docTransferCompareData.MainDocument.DocumentStatus = -1
+                docTransferCompareData.MainDocument.DocumentStatus = eDocumentStatus.None
             End If
             hdfDocumentID.Value = docTransferCompareData.MainDocument.DocumentID
             hdfDocumentShopID.Value = docTransferCompareData.MainDocument.DocumentShopID
@@ -521,14 +521,14 @@ Partial Class Inventory_TransferWithCostDocument
         Else
 
             If (objInv.SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, haveWorkingDocument, docTransferData, resultText)) Then
-                If (docTransferData.DocumentStatus = 0) Then
+                If (docTransferData.DocumentStatus = eDocumentStatus.Construct) Then
                     objInv.CancelDocument(docTransferData, resultText)
                     docTransferData = New Document_Data
-                    docTransferData.DocumentStatus = -1
+                    docTransferData.DocumentStatus = eDocumentStatus.None
                 End If
             Else
                 docTransferData = New Document_Data
-                docTransferData.DocumentStatus = -1
+                docTransferData.DocumentStatus = eDocumentStatus.None
             End If
 
             hdfDocumentID.Value = docTransferData.DocumentID

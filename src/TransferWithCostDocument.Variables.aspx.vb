@@ -67,7 +67,7 @@ Partial Public Class Inventory_TransferWithCostDocument
     Dim msgDelete As String = ""
     Dim msgCheckMaterial As String = ""
     Dim msgTransferUpToAmount As String = ""
-    Dim DocumentTypeID As Integer = 46
+    Dim DocumentTypeID As Integer = DocumentType.TransferWithCostDocument
     Dim RequestDocumentTypeID As Integer = 17
     Dim headHQOrBranch As Integer = 0
     Dim checkConHQ As Boolean = True
