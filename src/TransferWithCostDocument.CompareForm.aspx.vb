@@ -20,7 +20,7 @@ Partial Class Inventory_TransferWithCostDocument
         Dim iRowCounter As Integer = 0
 
         Dim bolDocDetailEdit As Boolean = False
-        Dim strSearch As String = ""
+        Dim strSearchResult As String = ""
 
         Dim strCode As String = ""
         Dim iUnitID As Integer = 0
@@ -35,7 +35,7 @@ Partial Class Inventory_TransferWithCostDocument
         Dim bDiscount As Boolean = False
         Dim iDocDetailID As Integer = 0
 
-        Dim intDefaultUnitBal As Integer = 0
+        Dim intEditMode As Integer = 0
         Dim decDefaultUnitRatio As Decimal
 
         ' The loop below sets ddlDiscount back to 1 for every line, so the posted discount type
@@ -145,7 +145,7 @@ Partial Class Inventory_TransferWithCostDocument
                         iVAT = ddlVAT.SelectedValue
                         iUnitID = RetrieveUnitLargeIDFromUnitCombo(ddlUnit.SelectedValue)
                     End If
-                    intDefaultUnitBal = -1
+                    intEditMode = -1
 
                     ' This holds the list index, not the DocDetailID. The hidden inputs in each
                     ' row are named with the same index.
@@ -157,11 +157,11 @@ Partial Class Inventory_TransferWithCostDocument
                     ddlDiscount.SelectedValue = 1
                     sErrColor = ""
 
-                    ' intDefaultUnitBal becomes -1 once the edited line has been passed. Lines
+                    ' intEditMode becomes -1 once the edited line has been passed. Lines
                     ' before it go to tr1 and lines after it go to tr2, with the edit row rendered
                     ' between them. When no line is being edited, every line goes to tr1. The
                     ' edited line itself is written to neither table.
-                    If intDefaultUnitBal > -1 Then
+                    If intEditMode > -1 Then
                         If decRequestAmount <> docTransferCompareData.MainDocument.DocDetailList(i).Amount Then
                             sErrColor = " style=""color:red;"""
                         End If
@@ -329,21 +329,21 @@ Partial Class Inventory_TransferWithCostDocument
             trEdit.Style.Add("display", "")
             ddlDiscount.SelectedValue = If(bDiscount, 2, 1)
 
-            Dim arrayMaterialCode As List(Of POSINV.ListMaterialDetail_Data)
+            Dim listMaterial As List(Of POSINV.ListMaterialDetail_Data)
             ' Only the first match returned by the search is used.
-            arrayMaterialCode = SearchMaterialByCodeAndName(strCode, strSearch)
+            listMaterial = SearchMaterialByCodeAndName(strCode, strSearchResult)
 
-            If arrayMaterialCode.Count > 0 Then
+            If listMaterial.Count > 0 Then
                 btnSaveMaterial.Disabled = False
 
                 txtCode.Text = strCode
                 txtAmount.Text = decAmount.ToString(formatObject.MaterialQtyFormat, InvC)
-                lbMaterialName.Text = Server.HtmlEncode(arrayMaterialCode(0).MaterialName)
+                lbMaterialName.Text = Server.HtmlEncode(listMaterial(0).MaterialName)
                 lbMaterialName.ForeColor = Drawing.Color.Black
 
                 txtDiscount.Text = decDisc.ToString(formatObject.CurrencyFormat, InvC)
 
-                UnitName(FocusControl.Price, iDocDetailID, arrayMaterialCode(0).MaterialID, iUnitID, CInt(Request.QueryString("DocumentShopID")))
+                UnitName(FocusControl.Price, iDocDetailID, listMaterial(0).MaterialID, iUnitID, CInt(Request.QueryString("DocumentShopID")))
 
                 txtDiscount.Text = decDisc.ToString(formatObject.CurrencyFormat, InvC)
 
@@ -404,23 +404,23 @@ Partial Class Inventory_TransferWithCostDocument
             ' edit.
             If Not Request.QueryString("selMaterial") Is Nothing And actionBy = FocusControl.Initail Then 'เมื่อโหลดเเละกำลัง Query สินค้าที่กำลังเลือกอยู่
 
-                Dim arrayMaterialCode As List(Of POSINV.ListMaterialDetail_Data)
-                arrayMaterialCode = SearchMaterialByCodeAndName(Request.QueryString("MaterialCode"), strSearch)
+                Dim listMaterial As List(Of POSINV.ListMaterialDetail_Data)
+                listMaterial = SearchMaterialByCodeAndName(Request.QueryString("MaterialCode"), strSearchResult)
 
-                If arrayMaterialCode.Count > 0 Then
+                If listMaterial.Count > 0 Then
                     btnSaveMaterial.Disabled = False
 
                     txtCode.Text = Request.QueryString("MaterialCode")
-                    lbMaterialName.Text = Server.HtmlEncode(arrayMaterialCode(0).MaterialName)
+                    lbMaterialName.Text = Server.HtmlEncode(listMaterial(0).MaterialName)
                     lbMaterialName.ForeColor = Drawing.Color.Black
                     ' The default quantity for the picked material comes from AddAmount.
-                    txtAmount.Text = arrayMaterialCode(0).AddAmount.ToString(formatObject.MaterialQtyFormat, InvC)
+                    txtAmount.Text = listMaterial(0).AddAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                     txtAmount.Focus()
                     txtDiscount.Text = Zero.ToString(formatObject.CurrencyFormat, InvC)
-                    ddlVAT.SelectedValue = arrayMaterialCode(0).MaterialTaxType
+                    ddlVAT.SelectedValue = listMaterial(0).MaterialTaxType
 
                     ' Unit -1 is passed here, where the edited-line branch passes the line's unit.
-                    UnitName(FocusControl.Code, iDocDetailID, arrayMaterialCode(0).MaterialID, -1, CInt(Request.QueryString("DocumentShopID")))
+                    UnitName(FocusControl.Code, iDocDetailID, listMaterial(0).MaterialID, -1, CInt(Request.QueryString("DocumentShopID")))
                     ' Any field that is not numeric leaves its value at 0 for the total
                     ' calculation.
                     If IsNumeric(txtAmount.Text) Then

@@ -20,7 +20,7 @@ Partial Class Inventory_TransferWithCostDocument
     ''' the staff footer from one document.
     ''' </summary>
     Private Sub DisplayDocumentHeaderAndSummary(ByVal dData As Document_Data)
-        Dim lComumnQty As Integer = 0
+        Dim lColumnQty As Integer = 0
 
         ' Status -1 shows "-". Any other status shows the localized text from the status list, and
         ' if no entry matches, the label keeps its previous text.
@@ -117,12 +117,12 @@ Partial Class Inventory_TransferWithCostDocument
             lbGrandTotal.Text = dData.DocSummary.GrandTotal.ToString(formatObject.CurrencyFormat, InvC)
         End If
 
-        ' The footer cell spans lComumnQty columns. This must match the detail table's column
+        ' The footer cell spans lColumnQty columns. This must match the detail table's column
         ' count for the footer to cover the full width.
         If docTypeProperty.IsUseCompareForm = True Then
-            lComumnQty = 16
+            lColumnQty = 16
         Else
-            lComumnQty = COLSPAN_COMPAREFORM
+            lColumnQty = COLSPAN_COMPAREFORM
         End If
 
 
@@ -131,7 +131,7 @@ Partial Class Inventory_TransferWithCostDocument
         sb_footer.Append("<tfoot>")
 
         sb_footer.Append("<tr style=""height:25px;"">")
-        sb_footer.Append("<td colspan=""" & lComumnQty & """>")
+        sb_footer.Append("<td colspan=""" & lColumnQty & """>")
 
         sb_footer.Append("<div class=""pagination"">")
 
@@ -563,10 +563,10 @@ Partial Class Inventory_TransferWithCostDocument
     Private Sub UnitName(ByVal actionby As FocusControl, ByVal editDocDetailID As Integer, ByVal materialID As Integer, ByVal selUnitID As Integer, ByVal ShopID As Integer)
         Dim listMaterialUnit_obj As New List(Of MaterialUnitForDocDetail_Data)
         Dim sValue As String = ""
-        Dim sSelUnit As String = ""
-        Dim ssPriceleft As String = ""
-        Dim ssPriceRight As String = ""
-        Dim ss_Price As String = ""
+        Dim sUnitStock As String = ""
+        Dim sSelectedUnitStock As String = ""
+        Dim sSelectedUnitPrice As String = ""
+        Dim sUnitPrice As String = ""
         Dim listItem_obj As ListItem
 
         ddlUnit.Items.Clear()
@@ -602,10 +602,10 @@ Partial Class Inventory_TransferWithCostDocument
         unitQty = 0
         qty = 0
         sValue = ""
-        sSelUnit = ""
-        ssPriceleft = ""
-        ss_Price = ""
-        ssPriceRight = ""
+        sUnitStock = ""
+        sSelectedUnitStock = ""
+        sUnitPrice = ""
+        sSelectedUnitPrice = ""
 
         Try
 
@@ -632,18 +632,18 @@ Partial Class Inventory_TransferWithCostDocument
                     Else
                         unitQty = 0
                     End If
-                    sSelUnit = "<span style=""color:blue;"">" & unitQty.ToString(formatObject.MaterialQtyFormat, InvC) & " " & listMaterialUnit_obj.Item(i).UnitLargeName & "</span>"
+                    sUnitStock = "<span style=""color:blue;"">" & unitQty.ToString(formatObject.MaterialQtyFormat, InvC) & " " & listMaterialUnit_obj.Item(i).UnitLargeName & "</span>"
 
                     ' A default price of zero or less leaves the price text empty rather than
                     ' showing 0.
                     If listMaterialUnit_obj.Item(i).DefaultPrice > 0 Then
-                        ss_Price = listMaterialUnit_obj.Item(i).DefaultPrice.ToString(formatObject.CurrencyFormat, InvC)
+                        sUnitPrice = listMaterialUnit_obj.Item(i).DefaultPrice.ToString(formatObject.CurrencyFormat, InvC)
                     Else
-                        ss_Price = ""
+                        sUnitPrice = ""
                     End If
                     listItem_obj = New ListItem
                     listItem_obj.Text = listMaterialUnit_obj.Item(i).UnitLargeName
-                    listItem_obj.Value = GetUnitValueFromMaterialUnitForDocDetail(listMaterialUnit_obj, i, sSelUnit, ss_Price)
+                    listItem_obj.Value = GetUnitValueFromMaterialUnitForDocDetail(listMaterialUnit_obj, i, sUnitStock, sUnitPrice)
 
                     ddlUnit.Items.Add(listItem_obj)
 
@@ -656,15 +656,15 @@ Partial Class Inventory_TransferWithCostDocument
                             ' The stock on hand is stored already converted into the selected
                             ' unit.
                             hdfStockOnHand.Value = unitQty.ToString(formatObject.CurrencyFormat, InvC)
-                            ssPriceleft = sSelUnit
-                            ssPriceRight = ss_Price
+                            sSelectedUnitStock = sUnitStock
+                            sSelectedUnitPrice = sUnitPrice
                         End If
                     Else
                         If listMaterialUnit_obj.Item(i).IsDefault Then
                             sValue = listItem_obj.Value
                             hdfStockOnHand.Value = unitQty.ToString(formatObject.CurrencyFormat, InvC)
-                            ssPriceleft = sSelUnit
-                            ssPriceRight = ss_Price
+                            sSelectedUnitStock = sUnitStock
+                            sSelectedUnitPrice = sUnitPrice
                         End If
                     End If
                 Next
@@ -680,19 +680,19 @@ Partial Class Inventory_TransferWithCostDocument
             ' box keeps what it holds.
             If sValue <> "" Then
                 ddlUnit.SelectedValue = sValue
-                If actionby = FocusControl.Code Then txtPricePerUnit.Text = ssPriceRight
+                If actionby = FocusControl.Code Then txtPricePerUnit.Text = sSelectedUnitPrice
             End If
 
             ' A change of unit replaces the price box with the selected unit's price, only when
             ' that unit has a positive default price.
             Select Case actionby
                 Case FocusControl.Unit
-                    If ssPriceRight <> "" Then
-                        txtPricePerUnit.Text = ssPriceRight
+                    If sSelectedUnitPrice <> "" Then
+                        txtPricePerUnit.Text = sSelectedUnitPrice
                     End If
             End Select
 
-            lbMaterialStock.Text = ssPriceleft
+            lbMaterialStock.Text = sSelectedUnitStock
 
             ' hdfMaterialUnitID receives the whole packed "id|stock|price" value, not the bare
             ' unit id. Read it back through RetrieveUnitLargeIDFromUnitCombo.

@@ -237,10 +237,10 @@ Partial Class Inventory_TransferWithCostDocument
 
     Protected Sub btnDelete_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnDelete.ServerClick
         Dim lstChkItem As String = ""
-        Dim indexList As Integer()
+        Dim docDetailIDs As Integer()
         Dim msgRes As String = ""
         ' Checked boxes named chk post their values as one comma-separated string, and each value
-        ' is a line index.
+        ' is a line's DocDetailID.
         lstChkItem = Request.Form.Item("chk")
         Dim strSplit As String = ""
         Dim i As Integer
@@ -252,33 +252,33 @@ Partial Class Inventory_TransferWithCostDocument
                 Dim lineArr As String()
 
                 lineArr = strSplit.Split(",")
-                ReDim indexList(-1)
+                ReDim docDetailIDs(-1)
                 For i = 0 To lineArr.Length - 1
-                    ReDim Preserve indexList(indexList.Length)
-                    indexList(indexList.Length - 1) = lineArr(i)
+                    ReDim Preserve docDetailIDs(docDetailIDs.Length)
+                    docDetailIDs(docDetailIDs.Length - 1) = lineArr(i)
                 Next
             Else
-                ReDim indexList(-1)
-                ReDim Preserve indexList(indexList.Length)
-                indexList(indexList.Length - 1) = strSplit
+                ReDim docDetailIDs(-1)
+                ReDim Preserve docDetailIDs(docDetailIDs.Length)
+                docDetailIDs(docDetailIDs.Length - 1) = strSplit
             End If
         Else
-            ReDim indexList(-1)
-            ReDim Preserve indexList(indexList.Length)
+            ReDim docDetailIDs(-1)
+            ReDim Preserve docDetailIDs(docDetailIDs.Length)
         End If
 
         ' Actions 2 and 3 delete the same way and both return to the Action 2 view; other Action
         ' values delete nothing.
-        If indexList.Count > 0 Then
+        If docDetailIDs.Count > 0 Then
             If Request.QueryString.Item("Action") = 2 Then
-                If DeleteMaterialInDocDetail(indexList, msgRes) Then
+                If DeleteMaterialInDocDetail(docDetailIDs, msgRes) Then
                     Response.Redirect("TransferWithCostDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = msgRes
                     CheckForWorkingDocument(staffID, msgRes)
                 End If
             ElseIf Request.QueryString.Item("Action") = 3 Then
-                If DeleteMaterialInDocDetail(indexList, msgRes) Then
+                If DeleteMaterialInDocDetail(docDetailIDs, msgRes) Then
                     Response.Redirect("TransferWithCostDocument.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = msgRes
@@ -330,12 +330,12 @@ Partial Class Inventory_TransferWithCostDocument
     End Sub
 
     Protected Sub ddlUnit_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlUnit.SelectedIndexChanged
-        Dim iRatio As Integer
+        Dim unitLargeID As Integer
         Dim curentStock As String = ""
         Dim priceOfUnit As String = ""
         ' Stock and price for the chosen unit come from the selected unit value, so switching
         ' units refreshes both without a database call here.
-        RetrieveAllUnitValueFromUnitCombo(ddlUnit.SelectedValue, iRatio, curentStock, priceOfUnit)
+        RetrieveAllUnitValueFromUnitCombo(ddlUnit.SelectedValue, unitLargeID, curentStock, priceOfUnit)
         lbMaterialStock.Text = curentStock
         txtPricePerUnit.Text = priceOfUnit
     End Sub

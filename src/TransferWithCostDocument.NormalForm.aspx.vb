@@ -20,7 +20,7 @@ Partial Class Inventory_TransferWithCostDocument
         Dim EditMode As Integer = 0
         Dim DocDetailID As Integer = 0
       
-        Dim EditDiscountMaterial As Boolean = False
+        Dim DocDetailEdit As Boolean = False
 
         Dim MaterialCode As String = ""
 
@@ -76,7 +76,7 @@ Partial Class Inventory_TransferWithCostDocument
             ddlDiscount.SelectedValue = 1
             For i As Integer = 0 To docTransferData.DocDetailList.Count - 1
                 If DocDetailID = docTransferData.DocDetailList(i).DocDetailID Then
-                    EditDiscountMaterial = True
+                    DocDetailEdit = True
                     MaterialCode = docTransferData.DocDetailList(i).MaterialCode
 
                     UnitID = docTransferData.DocDetailList(i).UnitID
@@ -218,13 +218,13 @@ Partial Class Inventory_TransferWithCostDocument
         tr2.Text = sb_row2.ToString
 
         Dim dtListEditMaterial As New List(Of ListMaterialDetail_Data)
-        Dim DiscountCode As String = ""
+        Dim SearchResultText As String = ""
         ' The Center default is overwritten straight away. A missing DocumentShopID query value
         ' passes Nothing on.
-        Dim tmpDocumentShopType As String = Document_ShopType.Center
-        tmpDocumentShopType = Request.QueryString("DocumentShopID")
-        If EditDiscountMaterial Then
-            dtListEditMaterial = SearchMaterialByCodeAndName(MaterialCode, DiscountCode)
+        Dim QueryDocumentShopID As String = Document_ShopType.Center
+        QueryDocumentShopID = Request.QueryString("DocumentShopID")
+        If DocDetailEdit Then
+            dtListEditMaterial = SearchMaterialByCodeAndName(MaterialCode, SearchResultText)
 
             If dtListEditMaterial.Count > 0 Then
                 btnSaveMaterial.Disabled = False
@@ -237,7 +237,7 @@ Partial Class Inventory_TransferWithCostDocument
                 ' Set again after UnitName below, so the box always ends up holding the line's
                 ' discount.
                 txtDiscount.Text = DiscountValue.ToString(formatObject.CurrencyFormat, InvC)
-                UnitName(FocusControl.Price, DocDetailID, dtListEditMaterial(0).MaterialID, UnitID, tmpDocumentShopType)
+                UnitName(FocusControl.Price, DocDetailID, dtListEditMaterial(0).MaterialID, UnitID, QueryDocumentShopID)
                 txtDiscount.Text = DiscountValue.ToString(formatObject.CurrencyFormat, InvC)
                 ddlVAT.SelectedValue = MaterialVATType
                 Select Case actionBy
@@ -285,7 +285,7 @@ Partial Class Inventory_TransferWithCostDocument
             End Select
 
         ElseIf Request.QueryString("selMaterial") IsNot Nothing And actionBy = FocusControl.Initail Then
-            dtListEditMaterial = SearchMaterialByCodeAndName(Request.QueryString("MaterialCode"), DiscountCode)
+            dtListEditMaterial = SearchMaterialByCodeAndName(Request.QueryString("MaterialCode"), SearchResultText)
             If dtListEditMaterial.Count > 0 Then
                 btnSaveMaterial.Disabled = False
 
@@ -300,7 +300,7 @@ Partial Class Inventory_TransferWithCostDocument
                 ' A unit of -1 is passed because no stored line supplies one. This runs before the
                 ' boxes are parsed below, so the total uses whatever the price box holds
                 ' afterwards.
-                UnitName(FocusControl.Code, DocDetailID, dtListEditMaterial(0).MaterialID, -1, tmpDocumentShopType)
+                UnitName(FocusControl.Code, DocDetailID, dtListEditMaterial(0).MaterialID, -1, QueryDocumentShopID)
 
                 ' Each value stays 0 when its box is not numeric, so the total is still
                 ' calculated.
@@ -326,7 +326,7 @@ Partial Class Inventory_TransferWithCostDocument
                 txtDiscount.Text = Zero.ToString(formatObject.CurrencyFormat, InvC)
 
                 ' Called with -1 and 0 because there is no line or item to take a unit from.
-                UnitName(FocusControl.Code, -1, 0, -1, tmpDocumentShopType)
+                UnitName(FocusControl.Code, -1, 0, -1, QueryDocumentShopID)
 
                 lbTotal.Text = ""
                 txtDiscount.Text = Zero.ToString(formatObject.CurrencyFormat, InvC)
