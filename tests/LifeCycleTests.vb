@@ -1,4 +1,4 @@
-''' <summary>Jobs 2, 3, 11, 12 and 13: create, save the header, approve, cancel, the working document.</summary>
+''' <summary>Create, save the header, approve, cancel, the working document.</summary>
 Public Class LifeCycleTests
     <Fact>
     Public Sub CreateShowsNewDocumentInConstruct()

@@ -1,4 +1,4 @@
-''' <summary>Jobs 4 to 9: code look-up, recalculation, unit change, add, edit and delete lines.</summary>
+''' <summary>Code look-up, recalculation, unit change, add, edit and delete lines.</summary>
 Public Class LineTests
     <Fact>
     Public Sub CodeFillsTheEditRow()

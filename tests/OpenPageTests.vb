@@ -1,4 +1,4 @@
-''' <summary>Job 1: opening the page.</summary>
+''' <summary>Opening the page.</summary>
 Public Class OpenPageTests
     <Fact>
     Public Sub SignedInPageShowsLabelsDatesAndInventories()

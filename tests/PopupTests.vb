@@ -1,4 +1,4 @@
-''' <summary>Job 17: each pop-up button registers its window.open script with the page's values.</summary>
+''' <summary>Each pop-up button registers its window.open script with the page's values.</summary>
 Public Class PopupTests
     Private Const Rest As String = "&LangID=2&StaffID=1&StaffRoleID=1&DocumentTypeID=46&RequestDocumentTypeID=17&InvenID=1&headHQOrBranch=0"
 

@@ -1,4 +1,4 @@
-''' <summary>Jobs 10, 14, 15 and 16: source inventory, from a request (and the compare form), from a template, from the material search.</summary>
+''' <summary>Source inventory, from a request (and the compare form), from a template, from the material search.</summary>
 Public Class SourceTests
     Private Const FromRequest As String = "&Action=4&DocumentID=1&DocumentShopID=2&RefDocumentShopID=2&DocumentStatus="
 
